@@ -71,7 +71,10 @@ Imports System.Diagnostics
         ProcessInfo.CreateNoWindow = True
         ProcessInfo.UseShellExecute = False
         Dim proc As Process = Process.Start(ProcessInfo)
-        proc.WaitForExit(Timeout)
+        If Not proc.WaitForExit(Timeout) Then
+            proc.Kill()
+            proc.WaitForExit()
+        End If
         Dim ExitCode As Integer = proc.ExitCode
         proc.Close()
         Return ExitCode
@@ -92,7 +95,7 @@ Imports System.Diagnostics
 
             ' Add a FileSystemAccessRule to the security settings.
             catDirAcl.AddAccessRule(New FileSystemAccessRule(Owner, _
-                           FileSystemRights.FullControl, _
+                           FileSystemRights.ReadAndExecute, _
                            InheritanceFlags.ObjectInherit Or InheritanceFlags.ContainerInherit, _
                            PropagationFlags.None, AccessControlType.Allow))
 
@@ -118,7 +121,7 @@ Imports System.Diagnostics
                 If Environment.OSVersion.Version.Major = 5 Then
                     creationDir = System.Environment.ExpandEnvironmentVariables("%ALLUSERSPROFILE%") & "\Desktop"
                 End If
-                If Environment.OSVersion.Version.Major = 6 Then
+                If Environment.OSVersion.Version.Major >= 6 Then
                     creationDir = System.Environment.ExpandEnvironmentVariables("%PUBLIC%") & "\Desktop"
                 End If
             End If
