@@ -66,8 +66,8 @@ Imports System.Diagnostics
 
     End Sub
 
-    Public Shared Function ExecuteCommand(ByVal Command1 As String, ByVal Command2 As String, ByVal Timeout As Integer) As Integer
-        Dim ProcessInfo As New ProcessStartInfo(Command1, Command2)
+    Public Shared Function ExecuteCommand(ByVal FileName As String, ByVal Arguments As String, ByVal Timeout As Integer) As Integer
+        Dim ProcessInfo As New ProcessStartInfo(FileName, Arguments)
         ProcessInfo.CreateNoWindow = True
         ProcessInfo.UseShellExecute = False
         Dim proc As Process = Process.Start(ProcessInfo)
