@@ -89,12 +89,12 @@ Imports System.Diagnostics
 
             ' Get the SecurityIdentifier of the special 
             ' group that represents everyone.
-            Dim Owner As New SecurityIdentifier( _
+            Dim Everyone As New SecurityIdentifier( _
                           WellKnownSidType.WorldSid, _
                           Nothing)
 
             ' Add a FileSystemAccessRule to the security settings.
-            catDirAcl.AddAccessRule(New FileSystemAccessRule(Owner, _
+            catDirAcl.AddAccessRule(New FileSystemAccessRule(Everyone, _
                            FileSystemRights.ReadAndExecute, _
                            InheritanceFlags.ObjectInherit Or InheritanceFlags.ContainerInherit, _
                            PropagationFlags.None, AccessControlType.Allow))
