@@ -112,8 +112,8 @@ Imports System.Diagnostics
 
     Public Function CreateShortCut(ByVal shortcutName As String, ByVal creationDir As String, ByVal targetFullpath As String, ByVal workingDir As String, ByVal iconFile As String, ByVal iconNumber As Integer) As Boolean
 
-        Dim w As Object
-        Dim s As Object
+        Dim shell As Object
+        Dim shortcut As Object
 
         Try
             If creationDir = "ALLUSERDESKTOP" Then
@@ -137,13 +137,13 @@ Imports System.Diagnostics
 
             End Try
 
-            w = CreateObject("WScript.Shell")
-            s = w.CreateShortcut(creationDir & "\" & shortcutName & ".lnk")
-            s.TargetPath = targetFullpath
-            s.WorkingDirectory = workingDir
-            s.WindowStyle = 1
-            s.IconLocation = iconFile & ", " & CStr(iconNumber)
-            s.Save()
+            shell = CreateObject("WScript.Shell")
+            shortcut = shell.CreateShortcut(creationDir & "\" & shortcutName & ".lnk")
+            shortcut.TargetPath = targetFullpath
+            shortcut.WorkingDirectory = workingDir
+            shortcut.WindowStyle = 1
+            shortcut.IconLocation = iconFile & ", " & CStr(iconNumber)
+            shortcut.Save()
             Return True
         Catch e As Exception
             Return False
